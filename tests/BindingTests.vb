@@ -21,6 +21,30 @@ Public Class BindingTests
     End Sub
 
     <Fact>
+    Public Sub SelectSqlWithDataSelGivesOnlyTheMatchingRows()
+        Dim bind As New Database.Binding(New Connection(Persons.NewFile()))
+        bind.SelectSql("SELECT * FROM Persons WHERE Age < ? ORDER BY ID", New DataSel("Age", 35))
+        Assert.Equal({"Ann", "Bob"}, bind.GetTable().Rows.Cast(Of DataRow).Select(Function(r) r("Name")))
+    End Sub
+
+    <Fact>
+    Public Sub AddNewSavesWhatIsTypedAsANewRow()
+        Dim path As String = Persons.NewFile()
+        Dim bind As Database.Binding = Bound(path)
+        Dim form As New Form, text As New TextBox
+        form.Controls.Add(text)
+        bind.AddBindingTO(text, "Name")
+        form.Show()
+        bind.AutoNumber("ID", "Persons")
+        bind.AddNew()
+        text.Text = "Dee"
+        bind.Save()
+        Assert.Equal({"Cid", "Ann", "Bob", "Dee"}, Persons.Names(path))
+        Assert.Equal(4L, bind.GetMaximumIndex("ID", "Persons"))
+        form.Close()
+    End Sub
+
+    <Fact>
     Public Sub BoundControlsFollowTheMovesUntilCleared()
         Dim bind As Database.Binding = Bound(Persons.NewFile())
         Dim form As New Form, text As New TextBox, label As New Label

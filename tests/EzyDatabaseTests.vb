@@ -37,8 +37,10 @@ Public Class EzyDatabaseTests
         Assert.True(db.INSERT("Persons", New DataInner("ID", 4), New DataInner("Name", "Dee"), New DataInner("Age", 19)))
         Assert.True(CBool(db.UPDATE("Persons", New DataInner("ID", 2), New DataInner("Name", "Anna"), New DataInner("Age", 31))))
         Assert.Equal({"Cid", "Anna", "Bob", "Dee"}, Persons.Names(path))
+        Assert.True(db.UPDATE(2, New DataInner("Name", "Bo")))
+        Assert.Equal({"Cid", "Anna", "Bo", "Dee"}, Persons.Names(path))
         db.DELETE(New DataInner("ID", 1))
-        Assert.Equal({"Anna", "Bob", "Dee"}, Persons.Names(path))
+        Assert.Equal({"Anna", "Bo", "Dee"}, Persons.Names(path))
         db.Table = "Persons"
         db.DELETE(1)
         Assert.Equal({"Anna", "Dee"}, Persons.Names(path))

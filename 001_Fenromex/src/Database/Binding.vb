@@ -44,7 +44,7 @@ Public Class Binding
             Else
                 ob = item.ColValue
             End If
-            com.Parameters(item.VariableName).Value = ob
+            com.Parameters.AddWithValue(item.VariableName, ob)
         Next
         CheckOpen()
         sa = New OleDb.OleDbDataAdapter(com)
@@ -128,6 +128,8 @@ Public Class Binding
         ' Drops any uncommitted row so only one pending new row exists.
         Bind_Source.CancelEdit()
         Bind_Source.AddNew()
+        ' Makes the new row current, as .NET does by itself and Mono does not.
+        Bind_Source.MoveLast()
 
     End Sub
     Public Sub Save()

@@ -232,6 +232,7 @@ Completed:
         Next
         sa.Update(ds, "Fenromex")
         chages = True
+        Return 1
     End Function
     Public Function DELETE(ByVal TableName As String, ByVal ID_Row As DataInner) As Integer
         Dim BSQL As New OleDbCommand
