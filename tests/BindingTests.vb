@@ -82,10 +82,7 @@ Public Class BindingTests
         Dim bind As Database.Binding = Bound(path)
         bind.MoveNext()
         bind.InsertImage(picture, "Photo")
-        Dim db As New EzyDatabase
-        db.ConnectToData(path)
-        db.SortBy = "ID"
-        db.Table = "Persons"
+        Dim db As EzyDatabase = Persons.ReadBack(path)
         Dim photo As Byte() = db.GetItem("Photo", 1)
         Assert.Equal({&HFF, &HD8}, photo.Take(2).Select(Function(b) CInt(b)))
         Assert.IsType(Of DBNull)(db.GetItem("Photo", 0))

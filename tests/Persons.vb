@@ -15,15 +15,19 @@ Module Persons
     End Function
 
     ''' <summary>
-    ''' The Name column of the file's rows in ID order, read back through a new EzyDatabase.
+    ''' The file's Persons rows in ID order, read back through a new EzyDatabase.
     ''' </summary>
-    Function Names(ByVal path As String) As String()
+    Function ReadBack(ByVal path As String) As EzyDatabase
         Dim db As New EzyDatabase
         db.ConnectToData(path)
         db.SortBy = "ID"
         db.Table = "Persons"
+        Return db
+    End Function
+
+    Function Names(ByVal path As String) As String()
         Dim list As New List(Of String)
-        db.Fill(list, "Name")
+        ReadBack(path).Fill(list, "Name")
         Return list.ToArray()
     End Function
 End Module
