@@ -21,10 +21,13 @@ Public Class BindingTests
     End Sub
 
     <Fact>
-    Public Sub SelectSqlWithDataSelGivesOnlyTheMatchingRows()
+    Public Sub SelectSqlGivesOnlyTheMatchingRowsAndThrowsOnABadQuery()
         Dim bind As New Database.Binding(New Connection(Persons.NewFile()))
         bind.SelectSql("SELECT * FROM Persons WHERE Age < ? ORDER BY ID", New DataSel("Age", 35))
         Assert.Equal({"Ann", "Bob"}, bind.GetTable().Rows.Cast(Of DataRow).Select(Function(r) r("Name")))
+        bind.SelectSql("SELECT * FROM Persons WHERE Age > ?", New DataSel("Age", 0))
+        Assert.Equal(3, bind.GetTable().Rows.Count)
+        Assert.ThrowsAny(Of Common.DbException)(Sub() bind.SelectSql("SELECT * FROM Nowhere"))
     End Sub
 
     <Fact>

@@ -5,6 +5,8 @@ Public Class EzyDatabaseTests
         Assert.True(New EzyDatabase().ConnectToData(path))
         Assert.True(New EzyDatabase().ConnectToData(path, "secret"))
         Assert.False(New EzyDatabase().ConnectToData(path & ".missing.mdb"))
+        File.Copy(path, path & ".COPY.MDB")
+        Assert.True(New EzyDatabase().ConnectToData(path & ".COPY.MDB"))
         Dim text As String = IO.Path.Combine(IO.Path.GetDirectoryName(path), "Notes.mdb")
         File.WriteAllText(text, "This is not a database, only some text to fill the header page.")
         Assert.False(New EzyDatabase().ConnectToData(text))
@@ -21,6 +23,9 @@ Public Class EzyDatabaseTests
         Dim list As New List(Of String)
         db.Fill(list, "Name")
         Assert.Equal({"Ann", "Bob", "Cid"}, list)
+        Dim photos As New List(Of String)
+        db.Fill(photos, "Photo")
+        Assert.Equal(New String(2) {}, photos)
         Dim box As New ListBox
         db.Fill(box, "Age")
         Assert.Equal({30L, 25L, 41L}, box.Items.Cast(Of Long))
@@ -35,7 +40,7 @@ Public Class EzyDatabaseTests
         db.SortBy = "ID"
         db.Table = "Persons"
         Assert.True(db.INSERT("Persons", New DataInner("ID", 4), New DataInner("Name", "Dee"), New DataInner("Age", 19)))
-        Assert.True(CBool(db.UPDATE("Persons", New DataInner("ID", 2), New DataInner("Name", "Anna"), New DataInner("Age", 31))))
+        Assert.Equal(1, db.UPDATE("Persons", New DataInner("ID", 2), New DataInner("Name", "Anna"), New DataInner("Age", 31)))
         Assert.Equal({"Cid", "Anna", "Bob", "Dee"}, Persons.Names(path))
         Assert.True(db.UPDATE(2, New DataInner("Name", "Bo")))
         Assert.Equal({"Cid", "Anna", "Bo", "Dee"}, Persons.Names(path))
@@ -54,5 +59,7 @@ Public Class EzyDatabaseTests
         Dim box As New ComboBox
         adaptor.Fill(box, "Name")
         Assert.Equal({"Ann", "Bob"}, box.Items.Cast(Of String))
+        adaptor.SelectSql("SELECT * FROM Persons WHERE Name > ? ORDER BY ID", New DataSel("Name", ""))
+        Assert.Equal(3L, adaptor.RowsCount())
     End Sub
 End Class

@@ -38,5 +38,6 @@ Public Class PublicsTests
     Public Sub CommandBuilderQuotesEachValueInOrder()
         Assert.Equal("SELECT * FROM T WHERE A = 'x' AND B = 'O''Neil'",
                      Publics.CommandBuilder("SELECT * FROM T WHERE A = %P AND B = %P", "x", "O'Neil"))
+        Assert.Equal("A = '50%P' AND B = 'x'", Publics.CommandBuilder("A = %P AND B = %P", "50%P", "x"))
     End Sub
 End Class

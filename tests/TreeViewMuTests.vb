@@ -46,6 +46,9 @@ Public Class TreeViewMuTests
         Assert.Null(tree.Getparentiof("b"))
         Assert.Null(tree.Getparentiof("c"))
         Assert.Equal("D", tree.Getparentiof("d").Text)
+        tree.Add("b", "B2", "a")
+        tree.Add("c", "C2", "b")
+        Assert.Equal("A\B2\C2", tree.Getparentiof("c").FullPath)
     End Sub
 
     <Fact>

@@ -67,7 +67,7 @@ Public Class EzyDatabase
     Public Function UPDATE(ByVal TableName As String, _
                             ByVal ID_Row As DataInner, _
                             ByVal ParamArray Data() As DataInner) As Integer
-        Return OleDbdata.UPDATE(TableName, ID_Row, Data) = 1
+        Return OleDbdata.UPDATE(TableName, ID_Row, Data)
     End Function
     Public Function UPDATE(ByVal rownumber As Integer, _
                            ByVal ParamArray Data() As Database.DataInner)

@@ -116,8 +116,14 @@ Public Class Publics
 
     Public Shared Function CommandBuilder(ByVal Text As String, ByVal ParamArray Data() As String) As String
         Dim result = Text
+        ' The search resumes after each inserted value, so a %P inside a value stays text.
+        Dim start As Integer = 0
         For Each d In Data
-            result = Replace(result, "%P", "'" & d.Replace("'", "''") & "'", 1, 1)
+            Dim at As Integer = result.IndexOf("%P", start, StringComparison.Ordinal)
+            If at < 0 Then Exit For
+            Dim quoted As String = "'" & d.Replace("'", "''") & "'"
+            result = result.Substring(0, at) & quoted & result.Substring(at + 2)
+            start = at + quoted.Length
         Next
         Return result
     End Function

@@ -145,7 +145,7 @@ Public Class TreeViewMu
             If tn.Name = PKey Then
                 ' Exit right after Remove so the For Each never continues over the changed
                 ' collection. The node's whole subtree goes with it.
-                Me.Nodes.Remove(tn)
+                Me.Nodes.Remove(tn) : Forget(tn)
                 Exit Sub
             Else
                 If DeleteIn(tn, PKey) Then Exit Sub
@@ -157,7 +157,7 @@ Public Class TreeViewMu
         For Each tn In tNode.Nodes
             If tn.Name = PKey Then
                 ' Return at once after Remove, for the same reason.
-                tNode.Nodes.Remove(tn)
+                tNode.Nodes.Remove(tn) : Forget(tn)
                 Return True
             ElseIf DeleteIn(tn, PKey) Then
                 Return True
@@ -165,6 +165,15 @@ Public Class TreeViewMu
         Next
         Return False
     End Function
+    ''' <summary>
+    ''' Drops the keys of a removed node and its subtree, so they can be added again.
+    ''' </summary>
+    Private Sub Forget(ByVal tNode As System.Windows.Forms.TreeNode)
+        _nowkeys.Remove(tNode.Name)
+        For Each tn As System.Windows.Forms.TreeNode In tNode.Nodes
+            Forget(tn)
+        Next
+    End Sub
     Public Function FindKey(ByVal PKey As String) As Boolean
         Return _nowkeys.Contains(PKey)
     End Function

@@ -37,9 +37,7 @@ Public Class Binding
 
         For Each item As DataSel In Data
             Dim ob As Object
-            ' In this late-bound comparison, an empty string and zero also equal Nothing, so they
-            ' are sent as DBNull too.
-            If item.ColValue = Nothing Then
+            If item.ColValue Is Nothing Then
                 ob = DBNull.Value
             Else
                 ob = item.ColValue
@@ -67,15 +65,11 @@ Public Class Binding
         End Try
     End Function
     Private Function CheckData() As Integer
-        Try
-            ds.Clear()
-            ' Rows are cleared first so they don't pile up across queries. If Fill fails, the
-            ' table is left empty and 0 is returned.
-            sa.Fill(ds, "Fenromex")
-            Return 1
-        Catch ex As Exception
-            Return 0
-        End Try
+        ds.Clear()
+        ' Rows are cleared first so they don't pile up across queries. If Fill fails, the
+        ' table is left empty and the error goes on to the caller of SelectSql.
+        sa.Fill(ds, "Fenromex")
+        Return 1
     End Function
     Public Sub FillTO(ByVal Cmo As ComboBox, ByVal ColumnName As String)
         Cmo.DataSource = Bind_Source
@@ -145,12 +139,12 @@ Public Class Binding
         sa.Update(ds.Tables("Fenromex"))
     End Sub
     Public Sub InsertImage(ByVal FileName As String, ByVal ColumnName As String)
-        Dim fsr As New FileStream(FileName, FileMode.Open, FileAccess.Read)
-        Dim img As Image = Image.FromStream(fsr)
-        fsr.Close()
         Dim ms As IO.MemoryStream = New MemoryStream
-        ' The stored image is always JPEG, whatever the source format.
-        img.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+        ' The image reads from the file until it is saved, so both stay open until then.
+        Using fsr As New FileStream(FileName, FileMode.Open, FileAccess.Read), img As Image = Image.FromStream(fsr)
+            ' The stored image is always JPEG, whatever the source format.
+            img.Save(ms, System.Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
         Bind_Source.EndEdit()
         ' Pending edits, such as a new row, are written before the picture is set, then the
         ' picture is written in a second update.

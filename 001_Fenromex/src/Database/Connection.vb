@@ -12,11 +12,11 @@ Public Class Connection
             Return 0
         End If
         Try
-            ' The extension test is case-sensitive. A name ending in neither keeps the previous
+            ' The extension test ignores case. A name ending in neither keeps the previous
             ' connection string, and with none set, Open fails and 0 is returned.
-            If filename.EndsWith("mdb") Then
+            If filename.EndsWith("mdb", StringComparison.OrdinalIgnoreCase) Then
                 con.ConnectionString = "PROVIDER=Microsoft.Jet.OLEDB.4.0;Data Source= '" & filename & "' ;"
-            ElseIf filename.EndsWith("accdb") Then
+            ElseIf filename.EndsWith("accdb", StringComparison.OrdinalIgnoreCase) Then
                 con.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source= '" & filename & "' ;Persist Security Info=False;"
             End If
             ' Opening and closing proves that the file and provider work.
@@ -34,9 +34,9 @@ Public Class Connection
             Return 0
         End If
         Try
-            If filename.EndsWith("mdb") Then
+            If filename.EndsWith("mdb", StringComparison.OrdinalIgnoreCase) Then
                 con.ConnectionString = "PROVIDER=Microsoft.Jet.OLEDB.4.0;Data Source= '" & filename & "' ;Jet OLEDB:Database Password=" & password & ";"
-            ElseIf filename.EndsWith("accdb") Then
+            ElseIf filename.EndsWith("accdb", StringComparison.OrdinalIgnoreCase) Then
                 con.ConnectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source= '" & filename & "' ;Jet OLEDB:Database Password=" & password & ";"
             End If
             con.Open()

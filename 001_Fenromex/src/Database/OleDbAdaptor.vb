@@ -24,7 +24,7 @@ Public Class OleDbAdaptor
         BSQL.CommandText = Sql
         For Each d In Data
             Dim value
-            If d.ColValue = Nothing Then
+            If d.ColValue Is Nothing Then
                 value = System.DBNull.Value
             Else
                 value = d.ColValue
@@ -114,7 +114,7 @@ Public Class OleDbAdaptor
     Public Sub Fill(ByRef stringList As List(Of String), ByVal col As String)
         If CheckData() = 1 Then
             For Each oRow As DataRow In ds.Tables("Fenromex").Rows
-                stringList.Add(CStr(oRow.Item(col)))
+                stringList.Add(If(IsDBNull(oRow.Item(col)), Nothing, CStr(oRow.Item(col))))
             Next
         End If
     End Sub
