@@ -3,12 +3,12 @@ Public Class TreeViewMu
     ''' <summary>
     ''' Keys of every node attached through this class. FindKey checks only this list, not the tree.
     ''' </summary>
-    Dim _nowkeys As New List(Of String)
+    Dim _keys As New List(Of String)
     ''' <summary>
     ''' Nodes waiting for a parent key that is not attached yet, in arrival order.
     ''' </summary>
-    Dim _tmp As New List(Of mystr)
-    Private Structure mystr
+    Dim _pending As New List(Of PendingNode)
+    Private Structure PendingNode
         Dim child As System.Windows.Forms.TreeNode
         Dim ParentKey As String
     End Structure
@@ -68,76 +68,76 @@ Public Class TreeViewMu
     End Function
     Private Function FindandConnect(ByVal tNode As System.Windows.Forms.TreeNode, ByVal PKey As String, ByVal Tr As System.Windows.Forms.TreeNode) As Boolean
         Dim tn As System.Windows.Forms.TreeNode
-        Dim tmp As Boolean
+        Dim found As Boolean
         For Each tn In tNode.Nodes
             If tn.Name = PKey Then
                 If Not FindKey(Tr.Name) Then
                     tn.Nodes.Add(Tr)
-                    _nowkeys.Add(Tr.Name)
+                    _keys.Add(Tr.Name)
                 End If
                 Return True
             Else
-                tmp = FindandConnect(tn, PKey, Tr)
-                If tmp = True Then Return True
+                found = FindandConnect(tn, PKey, Tr)
+                If found = True Then Return True
             End If
         Next
-        Return tmp
+        Return found
     End Function
-    Private Function FNC(ByVal Key As String, ByVal Tr As System.Windows.Forms.TreeNode) As Boolean
+    Private Function ConnectToKnownParent(ByVal Key As String, ByVal Tr As System.Windows.Forms.TreeNode) As Boolean
         Dim tn As System.Windows.Forms.TreeNode
-        Dim tmp As Boolean
-        ' A parent missing from _nowkeys cannot be in the tree, so the walk is skipped.
-        If _nowkeys.Contains(Key) = False Then Return False
+        Dim found As Boolean
+        ' A parent missing from _keys cannot be in the tree, so the walk is skipped.
+        If _keys.Contains(Key) = False Then Return False
         For Each tn In Me.Nodes
             If tn.Name = Key Then
-                ' Returns True even when the child key already exists, so chkold drops a pending
-                ' duplicate instead of keeping it.
+                ' Returns True even when the child key already exists, so AttachPending drops a
+                ' pending duplicate instead of keeping it.
                 If Not FindKey(Tr.Name) Then
                     tn.Nodes.Add(Tr)
-                    _nowkeys.Add(Tr.Name)
+                    _keys.Add(Tr.Name)
                 End If
                 Return True
             Else
-                tmp = FindandConnect(tn, Key, Tr)
-                If tmp = True Then Return True
+                found = FindandConnect(tn, Key, Tr)
+                If found = True Then Return True
             End If
         Next
-        Return tmp
+        Return found
     End Function
     Private Function FindandConnect(ByVal Key As String, ByVal Tr As System.Windows.Forms.TreeNode) As Boolean
         Dim tn As System.Windows.Forms.TreeNode
-        Dim tmp As Boolean
+        Dim found As Boolean
         For Each tn In Me.Nodes
             If tn.Name = Key Then
                 If Not FindKey(Tr.Name) Then
                     tn.Nodes.Add(Tr)
-                    _nowkeys.Add(Tr.Name)
+                    _keys.Add(Tr.Name)
                 End If
                 Return True
             Else
-                tmp = FindandConnect(tn, Key, Tr)
-                If tmp = True Then Return True
+                found = FindandConnect(tn, Key, Tr)
+                If found = True Then Return True
             End If
         Next
-        Return tmp
+        Return found
     End Function
     Private Function FindKey(ByVal tNode As System.Windows.Forms.TreeNode, ByVal PKey As String) As Boolean
         Dim tn As System.Windows.Forms.TreeNode
-        Dim tmp As Boolean
+        Dim found As Boolean
         For Each tn In tNode.Nodes
             If tn.Name = PKey Then
                 Return True
             Else
-                tmp = FindKey(tn, PKey)
-                If tmp = True Then Return True
+                found = FindKey(tn, PKey)
+                If found = True Then Return True
             End If
         Next
-        Return tmp
+        Return found
     End Function
     Public Sub clearing()
         ' Pending entries are cleared too, so they cannot attach to later nodes that reuse the
         ' same keys.
-        Me.Nodes.Clear() : _tmp.Clear() : _nowkeys.Clear()
+        Me.Nodes.Clear() : _pending.Clear() : _keys.Clear()
     End Sub
     Public Sub Delete(ByVal PKey As String)
         Dim tn As System.Windows.Forms.TreeNode
@@ -169,19 +169,19 @@ Public Class TreeViewMu
     ''' Drops the keys of a removed node and its subtree, so they can be added again.
     ''' </summary>
     Private Sub Forget(ByVal tNode As System.Windows.Forms.TreeNode)
-        _nowkeys.Remove(tNode.Name)
+        _keys.Remove(tNode.Name)
         For Each tn As System.Windows.Forms.TreeNode In tNode.Nodes
             Forget(tn)
         Next
     End Sub
     Public Function FindKey(ByVal PKey As String) As Boolean
-        Return _nowkeys.Contains(PKey)
+        Return _keys.Contains(PKey)
     End Function
     Public Sub Add(ByVal MyKey As String, ByVal Text As String)
         If Not FindKey(MyKey) Then
-            Me.Nodes.Add(MyKey, Text) : _nowkeys.Add(MyKey)
+            Me.Nodes.Add(MyKey, Text) : _keys.Add(MyKey)
         End If
-        chkold()
+        AttachPending()
     End Sub
     Public Sub Add(ByVal MyKey As String, ByVal Text As String, ByVal ParentKey As String)
         ' A key that is still pending does not count as found here.
@@ -189,30 +189,30 @@ Public Class TreeViewMu
         Dim tr As New Windows.Forms.TreeNode
         tr.Name = MyKey : tr.Text = Text
         ' The parent is present, so attach now and let waiting children of the new node follow.
-        If FNC(ParentKey, tr) Then
-            chkold()
+        If ConnectToKnownParent(ParentKey, tr) Then
+            AttachPending()
             Exit Sub
         End If
-        Dim tmp As mystr
-        tmp.child = tr : tmp.ParentKey = ParentKey
+        Dim pending As PendingNode
+        pending.child = tr : pending.ParentKey = ParentKey
         ' The parent is absent, so hold the node until that parent is added.
-        _tmp.Add(tmp)
+        _pending.Add(pending)
     End Sub
     Public Sub Add(ByVal Myself As System.Windows.Forms.TreeNode)
         If Not FindKey(Myself.Name) Then
-            Me.Nodes.Add(Myself) : _nowkeys.Add(Myself.Name)
+            Me.Nodes.Add(Myself) : _keys.Add(Myself.Name)
         End If
-        chkold()
+        AttachPending()
     End Sub
     Public Sub Add(ByVal Myself As System.Windows.Forms.TreeNode, ByVal ParentKey As String)
         If FindKey(Myself.Name) Then Exit Sub
-        If FNC(ParentKey, Myself) Then
-            chkold()
+        If ConnectToKnownParent(ParentKey, Myself) Then
+            AttachPending()
             Exit Sub
         End If
-        Dim tmp As mystr
-        tmp.child = Myself : tmp.ParentKey = ParentKey
-        _tmp.Add(tmp)
+        Dim pending As PendingNode
+        pending.child = Myself : pending.ParentKey = ParentKey
+        _pending.Add(pending)
     End Sub
     ''' <summary>
     ''' Attaches pending nodes whose parent is now present. After each success it restarts from
@@ -220,10 +220,10 @@ Public Class TreeViewMu
     ''' entries. Example: pending C under B, then B under A; adding A attaches B, and the restart
     ''' attaches C.
     ''' </summary>
-    Private Sub chkold()
-        For i As Integer = 0 To _tmp.Count - 1
-            If Me.FNC(_tmp(i).ParentKey, _tmp(i).child) = True Then
-                _tmp.RemoveAt(i) : chkold() : Exit For
+    Private Sub AttachPending()
+        For i As Integer = 0 To _pending.Count - 1
+            If Me.ConnectToKnownParent(_pending(i).ParentKey, _pending(i).child) = True Then
+                _pending.RemoveAt(i) : AttachPending() : Exit For
             End If
         Next
     End Sub
