@@ -7,15 +7,14 @@ Public Class OleDbAdaptor
     Public con As OleDbConnection
     Public sa As OleDbDataAdapter
     Private ds As New DataSet
-    Dim chages As Boolean = True
+    Dim changed As Boolean = True
     Public Sub New(ByVal Connection As Connection)
-        MyBase.new()
         Me.con = Connection
 
     End Sub
     Public Sub SelectSql(ByVal Sql As String)
         sa = New OleDbDataAdapter(Sql, con)
-        chages = True
+        changed = True
     End Sub
     Public Sub SelectSql(ByVal Sql As String, ByVal ParamArray Data() As DataSel)
         Dim BSQL As New OleDbCommand
@@ -33,7 +32,7 @@ Public Class OleDbAdaptor
         Next
         CheckOpen()
         sa = New OleDbDataAdapter(BSQL)
-        chages = True
+        changed = True
     End Sub
     Private Function CheckOpen() As Integer
         Try
@@ -45,23 +44,23 @@ Public Class OleDbAdaptor
     End Function
     Private Function CheckData() As Integer
         Try
-            If RefreshDataEveryGet = True Or chages = True Then
+            If RefreshDataEveryGet = True Or changed = True Then
                 ds.Clear()
                 sa.Fill(ds, "Fenromex")
-                chages = False
+                changed = False
             End If
             Return 1
         Catch ex As Exception
             Return 0
         End Try
     End Function
-    Private __rdeg As Boolean
+    Private _refreshDataEveryGet As Boolean
     Public Property RefreshDataEveryGet() As Boolean
         Get
-            Return __rdeg
+            Return _refreshDataEveryGet
         End Get
         Set(ByVal value As Boolean)
-            __rdeg = value
+            _refreshDataEveryGet = value
             If CheckData() = 1 Then
                 ds.Clear()
                 sa.Fill(ds, "Fenromex")
@@ -119,7 +118,7 @@ Public Class OleDbAdaptor
         End If
     End Sub
 
-    Private Function IGetRows(ByVal Data() As DataInner)
+    Private Function InsertColumns(ByVal Data() As DataInner)
         Dim itemCount As Integer
         Dim result As String = ""
         For Each d In Data
@@ -134,7 +133,7 @@ Public Class OleDbAdaptor
 Completed:
         Return result
     End Function
-    Private Function IGetRows2(ByVal Data() As DataInner)
+    Private Function InsertValues(ByVal Data() As DataInner)
         Dim itemCount As Integer
         Dim result As String = ""
         For Each d As DataInner In Data
@@ -149,7 +148,7 @@ Completed:
 Completed:
         Return result
     End Function
-    Private Function UGetRows(ByVal Data() As DataInner)
+    Private Function UpdateAssignments(ByVal Data() As DataInner)
         Dim itemCount As Integer
         Dim result As String = ""
         For Each d As DataInner In Data
@@ -172,7 +171,7 @@ Completed:
             BSQL.Parameters.Add(BSQL.CreateParameter).ParameterName = d.ColName
 
         Next
-        BSQL.CommandText = ("INSERT INTO " & TableName) & " (" & IGetRows(Data) & ") VALUES (" & IGetRows2(Data) & ")"
+        BSQL.CommandText = "INSERT INTO " & TableName & " (" & InsertColumns(Data) & ") VALUES (" & InsertValues(Data) & ")"
         For Each d In Data
             Dim value
             If d.ColValue Is Nothing Then
@@ -201,7 +200,7 @@ Completed:
         For Each d As DataInner In Data
             BSQL.Parameters.Add(BSQL.CreateParameter).ParameterName = "@" & d.ColName
         Next
-        BSQL.CommandText = "UPDATE " + TableName & " set " & UGetRows(Data) & " where [" & ID_Row.ColName & "] = @" & ID_Row.ColName
+        BSQL.CommandText = "UPDATE " + TableName & " set " & UpdateAssignments(Data) & " where [" & ID_Row.ColName & "] = @" & ID_Row.ColName
         For Each d In Data
             Dim value
             If d.ColValue Is Nothing Then
@@ -231,7 +230,7 @@ Completed:
             ds.Tables("Fenromex").Rows(rownumber)(d.ColName) = d.ColValue
         Next
         sa.Update(ds, "Fenromex")
-        chages = True
+        changed = True
         Return 1
     End Function
     Public Function DELETE(ByVal TableName As String, ByVal ID_Row As DataInner) As Integer
@@ -257,7 +256,7 @@ Completed:
         Dim builder As New OleDbCommandBuilder(sa)
         ds.Tables("Fenromex").Rows(rownumber).Delete()
         sa.Update(ds, "Fenromex")
-        chages = True
+        changed = True
     End Sub
 
 End Class
