@@ -11,8 +11,7 @@ Public Class Publics
     End Function
     Public Shared Function BytestoImage(ByVal Bytes() As Byte)
         Dim ms As MemoryStream = New MemoryStream(Bytes)
-        Dim img As Image = Image.FromStream(ms)
-        Return img
+        Return Image.FromStream(ms)
     End Function
     Public Shared Function ImagetoBytes(ByVal Images As Image) As Byte()
         Dim stream As New System.IO.MemoryStream()

@@ -87,15 +87,15 @@ Public Class Binding
     Public Shared Sub ClearBinding(ByVal ParamArray cnl() As Control)
         For Each item As Control In cnl
             If TypeOf item Is TextBox Then
-                CType(item, TextBox).DataBindings.Clear()
+                item.DataBindings.Clear()
             ElseIf TypeOf item Is Label Then
-                CType(item, Label).DataBindings.Clear()
+                item.DataBindings.Clear()
             ElseIf TypeOf item Is PictureBox Then
-                CType(item, PictureBox).DataBindings.Clear()
+                item.DataBindings.Clear()
             ElseIf TypeOf item Is DateTimePicker Then
-                CType(item, DateTimePicker).DataBindings.Clear()
+                item.DataBindings.Clear()
             ElseIf TypeOf item Is ComboBox Then
-                CType(item, ComboBox).DataBindings.Clear()
+                item.DataBindings.Clear()
 
             End If
         Next
