@@ -4,17 +4,17 @@ Imports Fenromex.Database
 ''' and delete calls.
 ''' </summary>
 Public Class EzyDatabase
-    Dim Cont As Connection = New Connection()
+    Dim con As Connection = New Connection()
     Dim OleDbdata As OleDbAdaptor
     Public Function ConnectToData(ByVal filename As String) As Boolean
         ' The adaptor is built before the file is tested, so it exists even when False is
         ' returned.
-        OleDbdata = New OleDbAdaptor(Cont)
-        Return Cont.ConnectToData(filename) = 1
+        OleDbdata = New OleDbAdaptor(con)
+        Return con.ConnectToData(filename) = 1
     End Function
     Public Function ConnectToData(ByVal filename As String, ByVal password As String) As Boolean
-        OleDbdata = New OleDbAdaptor(Cont)
-        Return Cont.ConnectToData(filename, password) = 1
+        OleDbdata = New OleDbAdaptor(con)
+        Return con.ConnectToData(filename, password) = 1
     End Function
     Dim _table As String
     Public Property SortBy As String
